@@ -11,6 +11,9 @@ Partial Public Class Form1
 
         'This call is required by the Windows Form Designer.
         InitializeComponent()
+        ' Mono's DataGrid fails on leaving focus while it has no DataSource.
+        DataGrid1.DataSource = New DataTable
+
 
     End Sub
 
