@@ -21,7 +21,7 @@ trap 'kill $standin' EXIT
 for try in $(seq 50); do (exec 3<>/dev/tcp/127.0.0.1/1433) 2>/dev/null && break; sleep 0.2; done
 if [ $project = tests ]; then
   # The hang timeout: a message box that nobody answers must not hold the run.
-  timeout 600 xvfb-run -a dotnet test tests --no-build
+  timeout 180 xvfb-run -a dotnet test tests --no-build
 elif [ -n "${DISPLAY:-}" ]; then
   mono src/bin/Debug/net48/SampleTiTaNClasses.exe
 else
