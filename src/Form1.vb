@@ -14,7 +14,6 @@ Partial Public Class Form1
         ' Mono's DataGrid fails on leaving focus while it has no DataSource.
         DataGrid1.DataSource = New DataTable
 
-
     End Sub
 
     ''' <summary>
