@@ -137,12 +137,13 @@ Module SqlServerStandIn
         Dim negotiate As Integer = Encoding.ASCII.GetString(sspi).IndexOf("NTLMSSP")
         Dim flags As Integer = (BitConverter.ToInt32(sspi, negotiate + 12) And Not 2) Or &H810000
         Dim domain As String = "STANDIN"
-        Dim targetInfo As Byte() = Bytes(2S, CShort(domain.Length * 2), domain, 1S, CShort(domain.Length * 2), domain, 0)
+        Dim domainSize As Short = CShort(domain.Length * 2)
+        Dim targetInfo As Byte() = Bytes(2S, domainSize, domain, 1S, domainSize, domain, 0)
         Dim nonce(7) As Byte
         Call New Random().NextBytes(nonce)
         Dim ntlm As Byte() = Bytes(Encoding.ASCII.GetBytes("NTLMSSP" & vbNullChar), 2,
-                                   CShort(domain.Length * 2), CShort(domain.Length * 2), 56, flags, nonce, 0L,
-                                   CShort(targetInfo.Length), CShort(targetInfo.Length), 56 + domain.Length * 2,
+                                   domainSize, domainSize, 56, flags, nonce, 0L,
+                                   CShort(targetInfo.Length), CShort(targetInfo.Length), 56 + domainSize,
                                    New Byte() {6, 1, 0, 0, 0, 0, 0, 15}, domain, targetInfo)
         Dim ntlmOid As Byte() = {6, 10, &H2B, 6, 1, 4, 1, &H82, &H37, 2, 2, 10}
         Return Token(&HED, Der(&HA1, Der(&H30, Bytes(Der(&HA0, {&HA, 1, 1}), Der(&HA1, ntlmOid), Der(&HA2, Der(4, ntlm))))))
