@@ -28,7 +28,7 @@ Partial Public Class Form1
     ''' The first Gender only carries the sort expression, left unset here so rows come back
     ''' unsorted. The second one runs the query.
     ''' </summary>
-    Private Sub Button1_Click(ByVal sender As Object, ByVal e As _
+    Private Sub btnSelect_Click(ByVal sender As Object, ByVal e As _
    System.EventArgs) Handles btnSelect.Click
         Dim objCommand As New Gender
         Dim objGetData As New Gender
@@ -39,7 +39,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInsert.Click
+    Private Sub btnInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInsert.Click
         Dim cls As New Gender
         Dim getdata As New Gender
         Dim myRows As Integer = 0
