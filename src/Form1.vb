@@ -30,10 +30,10 @@ Partial Public Class Form1
     ''' </summary>
     Private Sub btnSelect_Click(ByVal sender As Object, ByVal e As _
    System.EventArgs) Handles btnSelect.Click
-        Dim objCommand As New Gender
+        Dim objParameterClass As New Gender
         Dim objGetData As New Gender
         Try
-            DataGrid1.DataSource = objGetData.GenderSelectAll(objCommand)
+            DataGrid1.DataSource = objGetData.GenderSelectAll(objParameterClass)
         Catch myException As Exception
             MsgBox(myException.Message)
         End Try
