@@ -42,7 +42,6 @@ Partial Public Class Form1
     Private Sub btnInsert_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnInsert.Click
         Dim cls As New Gender
         Dim getdata As New Gender
-        Dim myRows As Integer = 0
         Try
             ' Id 3 is the same record the Update and Delete buttons target, so Insert must run
             ' first for them to find a row.
@@ -52,7 +51,7 @@ Partial Public Class Form1
 
             ' If the insert throws, the grid refresh below is skipped and the grid keeps showing
             ' its previous rows.
-            myRows = getdata.GenderInsert(cls)
+            getdata.GenderInsert(cls)
             DataGrid1.DataSource = getdata.GenderSelectAll(cls)
         Catch eEX As Exception
             MsgBox(eEX.Message)
@@ -63,13 +62,12 @@ Partial Public Class Form1
     Private Sub btnUpdate_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnUpdate.Click
         Dim cls As New Gender
         Dim getdata As New Gender
-        Dim myRows As Integer = 0
         Try
             cls.GenderGenderid = 3
             cls.GenderGender = "female2"
             cls.GenderNotes = "i will change the value of the table we added in the previous sub"
 
-            myRows = getdata.GenderUpdate(cls)
+            getdata.GenderUpdate(cls)
             DataGrid1.DataSource = getdata.GenderSelectAll(cls)
         Catch eEX As Exception
             MsgBox(eEX.Message)
@@ -80,11 +78,10 @@ Partial Public Class Form1
     Private Sub btnDelete_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelete.Click
         Dim cls As New Gender
         Dim getdata As New Gender
-        Dim myRows As Integer = 0
         Try
             cls.GenderGenderid = 3
 
-            myRows = getdata.GenderDelete(cls)
+            getdata.GenderDelete(cls)
             DataGrid1.DataSource = getdata.GenderSelectAll(cls)
         Catch eEX As Exception
             MsgBox(eEX.Message)
